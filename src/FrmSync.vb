@@ -37,7 +37,7 @@ Public Class FrmSync
     Function CheckForInternetConnection() As Boolean
         Try
             Using client = New WebClient()
-                Using stream = client.OpenRead("http://www.google.com")
+                Using stream = client.OpenRead(ConfigurationManager.AppSettings("InternetCheckUrl"))
                     Return True
                 End Using
             End Using
@@ -119,7 +119,7 @@ Open_Again:
             Me.Close()
         End If
 
-        murl = "https://api.orderhub.example/backend/web/lclo/download?idx=100&c2code=" & gBranchCode
+        murl = ConfigurationManager.AppSettings("OrderServiceUrl") & "?idx=100&c2code=" & gBranchCode
         mUrlDownloadOrderList = murl & "&type=orderList&provider=ES&res_format=1"
         mUrlDownloadOrder = murl & "&type=orderDownload&provider=ES&res_format=1"
         mUrlCheckOrderStatus = murl & "&type=orderDownloadUpdate&provider=ES&res_format=1"
