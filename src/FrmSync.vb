@@ -47,9 +47,11 @@ Public Class FrmSync
     End Function
 
     ''' <summary>
-    ''' Every activation minimizes the form, and Resize then hides it to the tray.
+    ''' The first activation minimizes the form, and Resize then hides it to the tray. Later
+    ''' activations leave the window shown.
     ''' </summary>
     Private Sub FrmSync_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+        RemoveHandler Me.Activated, AddressOf FrmSync_Activated
         Me.WindowState = FormWindowState.Minimized
         FrmSync_Resize(sender, e)
     End Sub
@@ -63,10 +65,8 @@ Public Class FrmSync
 
     Private Sub FrmSync_FormClosing(sender As Object, e As Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Try
-            ' This kills the first process with this program's name, which can be this one, so
-            ' closing ends the whole program.
-            Dim ps = Process.GetProcessesByName(gAppName)
-            If (ps.Length > 0) Then ps(0).Kill()
+            ' This kills this process, so closing ends the whole program.
+            Process.GetCurrentProcess.Kill()
         Catch ex As Exception
 
         End Try
@@ -215,8 +215,6 @@ Open_Again:
             Drd.Close()
 
             mStrResponse = methodRequestGet(mUrlDownloadOrderList)
-            ' methodRequestGet never sets mStatusCode, so this check reads the code left by the
-            ' last POST, or 0 on the first run.
             If CheckStatusErr() Then
                 CreateTextFile("Errlog_Start" & Now.ToString("ddMMMyyyyHHmmssff") & ".txt", mStatusCode & vbCrLf & mStrResponse)
                 Exit Sub
@@ -450,11 +448,14 @@ Check_Status:
             Dim response As String
 
             response = client.DownloadString(url)
+            ' The status code is recorded for both success and error responses, because
+            ' CheckStatusErr reads it after every request. DownloadString succeeds only on 2xx.
+            mStatusCode = HttpStatusCode.OK
             ' On a WebException, the previous mStrResponse is returned unchanged. DownloadOrder
             ' clears it to an empty string when each run ends.
             mStrResponse = response
         Catch ex As WebException
-
+            mStatusCode = CType(ex.Response, HttpWebResponse).StatusCode
         End Try
         Return mStrResponse
     End Function
