@@ -83,17 +83,16 @@ Public Class JobTests
     <Fact>
     Public Sub LostDatabaseStopsPollingUntilRestart()
         Using shop As New Shop(Rows, Orders(Order("A", "C1", "101")))
+            shop.ServerDetail("127.0.0.1," & shop.SqlPort, "B1", "1")
             shop.StartProgram()
             Assert.True(Shop.WaitFor(Function() shop.Reported() = "A"))
             shop.SqlServer.Kill()
             shop.SqlServer.WaitForExit()
-            Shop.DoubleClickTray()
-            Shop.Click("Download")
-            Assert.True(Shop.WaitFor(Function() Shop.Shown("Failed Database Connectivity!!")))
+            ' The red light's label carries the message; the next tick, a minute on, finds the database back.
+            Assert.True(Shop.WaitFor(Function() Shop.Xdotool("search --name ""^Failed Database Connectivity!!$""") <> "", 80))
             shop.StartSqlServer()
             File.WriteAllText(Path.Combine(shop.Folder, "orders.json"), Orders(Order("B", "C1", "101")))
-            Shop.Click("Download")
-            Thread.Sleep(5000)
+            Thread.Sleep(65000)
             Assert.Equal("", shop.Reported())
             Assert.Equal({"101|A"}, shop.Query("select OrdNo, CustOrdNo from PorderCount"))
         End Using

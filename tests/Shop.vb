@@ -36,8 +36,8 @@ Public Class Shop
         WaitFor(Function() Answers(WebPort))
     End Sub
 
-    Public Sub ServerDetail(ByVal server As String, ByVal branchCode As String)
-        IO.File.WriteAllLines(Path.Combine(Folder, "ServerDetail.txt"), {server, "shop", "sa", "secret", branchCode, "5"})
+    Public Sub ServerDetail(ByVal server As String, ByVal branchCode As String, Optional ByVal minutes As String = "5")
+        IO.File.WriteAllLines(Path.Combine(Folder, "ServerDetail.txt"), {server, "shop", "sa", "secret", branchCode, minutes})
     End Sub
 
     Public Sub Settings(ByVal internetCheckUrl As String)
@@ -117,9 +117,8 @@ Public Class Shop
         Xdotool("mousemove --window " & window & " 10 5 sleep 0.3 mousemove --window " & window & " 20 10 sleep 0.3 click 1")
     End Sub
 
-    ''' <summary>Double-clicks the tray icon, once no balloon covers it, until the window shows.</summary>
+    ''' <summary>Double-clicks the tray icon until the window shows; a balloon over it closes on a click.</summary>
     Public Shared Sub DoubleClickTray()
-        WaitFor(Function() Xdotool("search --onlyvisible --name DaldaVio") = "")
         Dim tray = Xdotool("-name SystemTray", "xwininfo").Split(vbLf).Where(Function(l) l.Contains("Absolute upper-left")).Select(Function(l) CInt(l.Split(":"c)(1)) + 12).ToArray()
         WaitFor(Function()
                     Xdotool("mousemove " & tray(0) & " " & tray(1) & " sleep 0.3 click 1 sleep 0.1 click 1")
