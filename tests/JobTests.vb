@@ -7,6 +7,9 @@ Imports Xunit
 
 ''' <summary>One test a job of the program, as ../shared/JOBS.md lists them, with the branches it rests on.</summary>
 Public Class JobTests
+    ' Mono under icewm now and then withdraws the window that the tray's double-click shows, and its
+    ' tray icon with it; a test of the tray then starts the program again.
+    Private Const TrayAttempts = 3
     Private Const Rows = "insert into info values (null); insert into acm values (7, 'Chemist', 'CL', 'C1', 'A'); insert into item values (101); insert into item values (102); insert into item values (103); insert into control values (100);"
 
     Private Shared Function Orders(ParamArray orderList() As String) As String
@@ -45,19 +48,23 @@ Public Class JobTests
 
     <Fact>
     Public Sub DownloadButtonImportsAtOnceAfterAServiceError()
-        Using shop As New Shop(Rows, Orders(Order("X", "C1")))
-            shop.StartProgram()
-            Assert.True(Shop.WaitFor(Function() shop.ErrLog("Errlog_Dwnld*.txt").Length = 1))
-            Assert.StartsWith("404" & vbCrLf & "{""response"":{""error"":", shop.ErrLog("Errlog_Dwnld*.txt")(0))
-            File.WriteAllText(Path.Combine(shop.Folder, "orders.json"), Orders(Order("Y", "C1", "101"), Order("X", "C1")))
-            Shop.DoubleClickTray()
-            Thread.Sleep(3000)
-            Shop.Click("Download")
-            Dim today = Date.Today.ToString("dd-MMM-yy", CultureInfo.InvariantCulture)
-            Assert.True(Shop.WaitFor(Function() shop.Query("select CustOrdNo, DayEndDate from PorderCount").SequenceEqual({"Y|" & today}), 10))
-            Shop.Click("Click To Minimize")
-            Assert.True(Shop.WaitFor(Function() Not Shop.Shown("Download")))
-        End Using
+        For attempt = 1 To TrayAttempts
+            Using shop As New Shop(Rows, Orders(Order("X", "C1")))
+                shop.StartProgram()
+                Assert.True(Shop.WaitFor(Function() shop.ErrLog("Errlog_Dwnld*.txt").Length = 1))
+                Assert.StartsWith("404" & vbCrLf & "{""response"":{""error"":", shop.ErrLog("Errlog_Dwnld*.txt")(0))
+                File.WriteAllText(Path.Combine(shop.Folder, "orders.json"), Orders(Order("Y", "C1", "101"), Order("X", "C1")))
+                If Not Shop.DoubleClickTray() Then Continue For
+                Thread.Sleep(3000)
+                Shop.Click("Download")
+                Dim today = Date.Today.ToString("dd-MMM-yy", CultureInfo.InvariantCulture)
+                Assert.True(Shop.WaitFor(Function() shop.Query("select CustOrdNo, DayEndDate from PorderCount").SequenceEqual({"Y|" & today}), 10))
+                Shop.Click("Click To Minimize")
+                Assert.True(Shop.WaitFor(Function() Not Shop.Shown("Download")))
+                Return
+            End Using
+        Next
+        Assert.Fail("The tray icon's double-click never showed the window")
     End Sub
 
     <Fact>
@@ -123,15 +130,19 @@ Public Class JobTests
 
     <Fact>
     Public Sub SecondCopyClosesItselfAndExitEndsTheFirst()
-        Using shop As New Shop(Rows, Orders(Order("A", "C1", "101")))
-            Dim first = shop.StartProgram()
-            Assert.True(Shop.WaitFor(Function() shop.Reported() = "A"))
-            Assert.False(Shop.Shown("Download"))
-            Shop.DoubleClickTray()
-            Assert.True(shop.StartProgram().WaitForExit(20000))
-            Assert.False(first.HasExited)
-            Shop.Click("Exit")
-            Assert.True(first.WaitForExit(10000))
-        End Using
+        For attempt = 1 To TrayAttempts
+            Using shop As New Shop(Rows, Orders(Order("A", "C1", "101")))
+                Dim first = shop.StartProgram()
+                Assert.True(Shop.WaitFor(Function() shop.Reported() = "A"))
+                Assert.False(Shop.Shown("Download"))
+                If Not Shop.DoubleClickTray() Then Continue For
+                Assert.True(shop.StartProgram().WaitForExit(20000))
+                Assert.False(first.HasExited)
+                Shop.Click("Exit")
+                Assert.True(first.WaitForExit(10000))
+                Return
+            End Using
+        Next
+        Assert.Fail("The tray icon's double-click never showed the window")
     End Sub
 End Class

@@ -118,13 +118,13 @@ Public Class Shop
     End Sub
 
     ''' <summary>Double-clicks the tray icon until the window shows; a balloon over it closes on a click.</summary>
-    Public Shared Sub DoubleClickTray()
+    Public Shared Function DoubleClickTray() As Boolean
         Dim tray = Xdotool("-name SystemTray", "xwininfo").Split(vbLf).Where(Function(l) l.Contains("Absolute upper-left")).Select(Function(l) CInt(l.Split(":"c)(1)) + 12).ToArray()
-        WaitFor(Function()
-                    Xdotool("mousemove " & tray(0) & " " & tray(1) & " sleep 0.3 click 1 sleep 0.1 click 1")
-                    Return WaitFor(Function() Shown("Download"), 2)
-                End Function)
-    End Sub
+        Return WaitFor(Function()
+                           Xdotool("mousemove " & tray(0) & " " & tray(1) & " sleep 0.3 click 1 sleep 0.1 click 1")
+                           Return WaitFor(Function() Shown("Download"), 2)
+                       End Function, 15)
+    End Function
 
     Private Shared Function Answers(ByVal port As Integer) As Boolean
         Try
