@@ -294,7 +294,7 @@ Valid_Item:
                                 ' $$$$ is a placeholder for the order number, which is only
                                 ' allocated inside the transaction below. Each row ends with a
                                 ' comma that is trimmed off when the insert is built.
-                                mPORDER = mPORDER & "($$$$,'" & Replace(mOrderno, "'", "''") & "','" & mOdt & "','CL'," & RecCount & "," & mItemCode & "," & mQty & ",'" & mBrandName & "','N','" & mOdt & "','" & Format(Now(), "hh:mm tt") & "'),"
+                                mPORDER = mPORDER & "($$$$,'" & Replace(mOrderno, "'", "''") & "','" & mOdt.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "','CL'," & RecCount & "," & mItemCode & "," & mQty.ToString(Globalization.CultureInfo.InvariantCulture) & ",'" & mBrandName & "','N','" & mOdt.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "','" & Format(Now(), "hh:mm tt") & "'),"
                             Next
                         Next
 
@@ -328,13 +328,13 @@ Valid_Item:
                                     gDA.InsertUpdateDeleteRecord(mStrsql, mTrn)
 
 
-                                    mStrsql = "insert into PorderCount(OrdNo,Odt,Acno,SMan,Tag,Ordtype,mTime,CustOrdNo,DayEndDate,DownloadDate) values(" & lmaxNo & ",'" & mOdt & "'," & RecCount & ",0,'N','" & mBrandName & "','" & Format(Now(), "hh:mm tt") & "','" & Replace(mOrderno, "'", "''") & "','" & Format(mDayendDate, "dd-MMM-yy") & "','" & Format(Now(), "dd-MMM-yy") & "')"
+                                    mStrsql = "insert into PorderCount(OrdNo,Odt,Acno,SMan,Tag,Ordtype,mTime,CustOrdNo,DayEndDate,DownloadDate) values(" & lmaxNo & ",'" & mOdt.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "'," & RecCount & ",0,'N','" & mBrandName & "','" & Format(Now(), "hh:mm tt") & "','" & Replace(mOrderno, "'", "''") & "','" & mDayendDate.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "','" & Now.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "')"
                                     gDA.InsertUpdateDeleteRecord(mStrsql, mTrn)
 
-                                    minsert = True
                                     mTrn.Commit()
+                                    minsert = True
                                 Catch ex
-                                    If Not IsDBNull(mTrn) Then
+                                    If mTrn?.Connection IsNot Nothing Then
                                         CreateTextFile("Errlog_Insert" & mOrderno & ".txt", mStrsql)
                                         mTrn.Rollback()
                                     End If
