@@ -451,11 +451,13 @@ Check_Status:
             ' The status code is recorded for both success and error responses, because
             ' CheckStatusErr reads it after every request. DownloadString succeeds only on 2xx.
             mStatusCode = HttpStatusCode.OK
-            ' On a WebException, the previous mStrResponse is returned unchanged. DownloadOrder
-            ' clears it to an empty string when each run ends.
             mStrResponse = response
         Catch ex As WebException
+            ' An error response's body is returned for the error log. An error with no response,
+            ' such as a refused connection, goes on to DownloadOrder, which logs its message.
+            If ex.Response Is Nothing Then Throw
             mStatusCode = CType(ex.Response, HttpWebResponse).StatusCode
+            mStrResponse = New StreamReader(ex.Response.GetResponseStream).ReadToEnd
         End Try
         Return mStrResponse
     End Function
@@ -501,6 +503,8 @@ Check_Status:
 
         Catch WebE As WebException
             ' The error body is kept in mStrResponse so the caller can write it to the error log.
+            ' An error with no response goes on to DownloadOrder, which logs its message.
+            If WebE.Response Is Nothing Then Throw
             mStatusCode = CType(WebE.Response, HttpWebResponse).StatusCode
             mResError = True
             Using reader = New StreamReader(WebE.Response.GetResponseStream)
