@@ -382,6 +382,7 @@ Check_Status:
         mError = True
         If InvokeRequired = True Then
             Invoke(New ProgramStopDel(AddressOf ProgramStop), New Object() {lMessage})
+            Exit Sub
         End If
         Me.WindowState = FormWindowState.Normal
         Switch(False, lMessage)
@@ -397,12 +398,15 @@ Check_Status:
     Protected Sub Switch(bool As Boolean, Optional ByVal lMessage As String = "")
         If lblGreen.InvokeRequired = True Then
             lblGreen.Invoke(New SwitchDelegate(AddressOf Switch), New Object() {bool, lMessage})
+            Exit Sub
         End If
         If lblRed.InvokeRequired = True Then
             lblRed.Invoke(New SwitchDelegate(AddressOf Switch), New Object() {bool, lMessage})
+            Exit Sub
         End If
         If Label2.InvokeRequired = True Then
             Label2.Invoke(New SwitchDelegate(AddressOf Switch), New Object() {bool, lMessage})
+            Exit Sub
         End If
 
         If (bool = False) Then
