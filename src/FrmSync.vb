@@ -404,19 +404,19 @@ Check_Status:
             lblRed.Invoke(New SwitchDelegate(AddressOf Switch), New Object() {bool, lMessage})
             Exit Sub
         End If
-        If Label2.InvokeRequired = True Then
-            Label2.Invoke(New SwitchDelegate(AddressOf Switch), New Object() {bool, lMessage})
+        If lblStatus.InvokeRequired = True Then
+            lblStatus.Invoke(New SwitchDelegate(AddressOf Switch), New Object() {bool, lMessage})
             Exit Sub
         End If
 
         If (bool = False) Then
             lblRed.Visible = True
             lblGreen.Visible = False
-            Label2.Text = lMessage
+            lblStatus.Text = lMessage
         Else
             lblRed.Visible = False
             lblGreen.Visible = True
-            Label2.Text = "Connected"
+            lblStatus.Text = "Connected"
         End If
     End Sub
     ''' <summary>

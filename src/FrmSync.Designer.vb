@@ -32,7 +32,7 @@ Partial Class FrmSync
         Me.ProgressBar1 = New System.Windows.Forms.ProgressBar()
         Me.BackgroundWorker1 = New System.ComponentModel.BackgroundWorker()
         Me.lblGreen = New System.Windows.Forms.Label()
-        Me.Label2 = New System.Windows.Forms.Label()
+        Me.lblStatus = New System.Windows.Forms.Label()
         Me.lblRed = New System.Windows.Forms.Label()
         Me.SuspendLayout()
         '
@@ -112,15 +112,15 @@ Partial Class FrmSync
         Me.lblGreen.Text = "Label3"
         Me.lblGreen.Visible = False
         '
-        'Label2
+        'lblStatus
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label2.Location = New System.Drawing.Point(37, 175)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(51, 15)
-        Me.Label2.TabIndex = 33
-        Me.Label2.Text = "Label2"
+        Me.lblStatus.AutoSize = True
+        Me.lblStatus.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblStatus.Location = New System.Drawing.Point(37, 175)
+        Me.lblStatus.Name = "lblStatus"
+        Me.lblStatus.Size = New System.Drawing.Size(51, 15)
+        Me.lblStatus.TabIndex = 33
+        Me.lblStatus.Text = "Label2"
         '
         'lblRed
         '
@@ -144,7 +144,7 @@ Partial Class FrmSync
         Me.Controls.Add(Me.btnMinimize)
         Me.Controls.Add(Me.ProgressBar1)
         Me.Controls.Add(Me.lblGreen)
-        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.lblStatus)
         Me.Controls.Add(Me.lblRed)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
@@ -162,7 +162,7 @@ Partial Class FrmSync
     Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
     Friend WithEvents BackgroundWorker1 As System.ComponentModel.BackgroundWorker
     Friend WithEvents lblGreen As System.Windows.Forms.Label
-    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents lblStatus As System.Windows.Forms.Label
     Friend WithEvents lblRed As System.Windows.Forms.Label
 
 End Class
