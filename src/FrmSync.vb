@@ -167,13 +167,13 @@ Open_Again:
         Dim mPORDER As String = ""
         Dim lmaxNo As Integer = 0
         Dim mTrn As SqlTransaction
-        Dim mOrderDWonload As String
+        Dim mOrderDownload As String
         Dim minsert As Boolean
-        Dim RecCount As Long = 0
+        Dim mAcno As Long = 0
         Dim Drd As SqlDataReader
         Dim drOrder As SqlDataReader
-        Dim mJsonObjectDwonload As JObject
-        Dim mJsonObjectDwonloadOrder As JObject
+        Dim mJsonObjectDownload As JObject
+        Dim mJsonObjectDownloadOrder As JObject
         Dim jaryOrders As JArray
         Dim mItemCode As String
         Dim mValidOrder As JArray
@@ -220,9 +220,9 @@ Open_Again:
                 Exit Sub
             End If
 
-            mJsonObjectDwonload = JObject.Parse(mStrResponse)
-            mJsonObjectDwonload = mJsonObjectDwonload.GetValue("response")
-            jaryOrders = mJsonObjectDwonload.GetValue("result")
+            mJsonObjectDownload = JObject.Parse(mStrResponse)
+            mJsonObjectDownload = mJsonObjectDownload.GetValue("response")
+            jaryOrders = mJsonObjectDownload.GetValue("result")
 
             If mStrResponse Is Nothing = False And jaryOrders Is Nothing = False Then
                 ' This first report sends the order count rather than a percent. ProgressChanged
@@ -241,9 +241,9 @@ Open_Again:
                     mOdt = Format(CType(jaryOrders(v).SelectToken("orderDate"), DateTime), "yyyy-MMM-dd")
                     mCustid = jaryOrders(v).SelectToken("custCode")
 
-                    mOrderDWonload = "{""orderDownload"":  [ { ""c2RefNo"": """ & mOrderno & """} ] }"
+                    mOrderDownload = "{""orderDownload"":  [ { ""c2RefNo"": """ & mOrderno & """} ] }"
 
-                    mStrResponse = methodRequest(mUrlDownloadOrder, mOrderDWonload, "POST")
+                    mStrResponse = methodRequest(mUrlDownloadOrder, mOrderDownload, "POST")
 
                     If CheckStatusErr() Then
                         CreateTextFile("Errlog_Dwnld" & Now.ToString("ddMMMyyyyHHmmssff") & ".txt", mStatusCode & vbCrLf & mStrResponse)
@@ -253,14 +253,14 @@ Open_Again:
                     ' The returned value is written as Acno into porder and PorderCount. When it
                     ' is zero, the order is not imported, but it is still reported to the service
                     ' below.
-                    RecCount = gDA.GetRecordsCount("select code from acm with (nolock) where slcd = 'CL' and altercode='" & Replace(mCustid, "'", "''") & "' and (status <> '*' or substring(name,1,1) <> '~')")
-                    If RecCount <> 0 Then
+                    mAcno = gDA.GetRecordsCount("select code from acm with (nolock) where slcd = 'CL' and altercode='" & Replace(mCustid, "'", "''") & "' and (status <> '*' or substring(name,1,1) <> '~')")
+                    If mAcno <> 0 Then
 
-                        mJsonObjectDwonloadOrder = JObject.Parse(mStrResponse)
-                        mJsonObjectDwonloadOrder = mJsonObjectDwonloadOrder.GetValue("response")
-                        mJsonObjectDwonloadOrder = mJsonObjectDwonloadOrder.GetValue("result")
+                        mJsonObjectDownloadOrder = JObject.Parse(mStrResponse)
+                        mJsonObjectDownloadOrder = mJsonObjectDownloadOrder.GetValue("response")
+                        mJsonObjectDownloadOrder = mJsonObjectDownloadOrder.GetValue("result")
 
-                        mValidOrder = mJsonObjectDwonloadOrder.GetValue("validOrders")
+                        mValidOrder = mJsonObjectDownloadOrder.GetValue("validOrders")
                         ' Returning here skips the status report for this order.
                         If mValidOrder Is Nothing Then Continue For
 
@@ -294,7 +294,7 @@ Valid_Item:
                                 ' $$$$ is a placeholder for the order number, which is only
                                 ' allocated inside the transaction below. Each row ends with a
                                 ' comma that is trimmed off when the insert is built.
-                                mPORDER = mPORDER & "($$$$,'" & Replace(mOrderno, "'", "''") & "','" & mOdt.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "','CL'," & RecCount & "," & mItemCode & "," & mQty.ToString(Globalization.CultureInfo.InvariantCulture) & ",'" & mBrandName & "','N','" & mOdt.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "','" & Format(Now(), "hh:mm tt") & "'),"
+                                mPORDER = mPORDER & "($$$$,'" & Replace(mOrderno, "'", "''") & "','" & mOdt.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "','CL'," & mAcno & "," & mItemCode & "," & mQty.ToString(Globalization.CultureInfo.InvariantCulture) & ",'" & mBrandName & "','N','" & mOdt.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "','" & Format(Now(), "hh:mm tt") & "'),"
                             Next
                         Next
 
@@ -328,7 +328,7 @@ Valid_Item:
                                     gDA.InsertUpdateDeleteRecord(mStrsql, mTrn)
 
 
-                                    mStrsql = "insert into PorderCount(OrdNo,Odt,Acno,SMan,Tag,Ordtype,mTime,CustOrdNo,DayEndDate,DownloadDate) values(" & lmaxNo & ",'" & mOdt.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "'," & RecCount & ",0,'N','" & mBrandName & "','" & Format(Now(), "hh:mm tt") & "','" & Replace(mOrderno, "'", "''") & "','" & mDayendDate.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "','" & Now.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "')"
+                                    mStrsql = "insert into PorderCount(OrdNo,Odt,Acno,SMan,Tag,Ordtype,mTime,CustOrdNo,DayEndDate,DownloadDate) values(" & lmaxNo & ",'" & mOdt.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "'," & mAcno & ",0,'N','" & mBrandName & "','" & Format(Now(), "hh:mm tt") & "','" & Replace(mOrderno, "'", "''") & "','" & mDayendDate.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "','" & Now.ToString("dd-MMM-yy", Globalization.CultureInfo.InvariantCulture) & "')"
                                     gDA.InsertUpdateDeleteRecord(mStrsql, mTrn)
 
                                     mTrn.Commit()
@@ -349,11 +349,11 @@ Valid_Item:
                     End If
 
                     'Update Status
-                    mOrderDWonload = "{""orderDownloadUpdate"":  [ { ""c2RefNo"": """ & mOrderno & """,""custCode"": """ & mCustid & """} ] }"
-                    mStrResponse = methodRequest(mUrlCheckOrderStatus, mOrderDWonload, "POST")
+                    mOrderDownload = "{""orderDownloadUpdate"":  [ { ""c2RefNo"": """ & mOrderno & """,""custCode"": """ & mCustid & """} ] }"
+                    mStrResponse = methodRequest(mUrlCheckOrderStatus, mOrderDownload, "POST")
 Check_Status:
                     If CheckStatusErr() Then
-                        CreateTextFile("Errlog_Update" & Now.ToString("ddMMMyyyyHHmmssff") & ".txt", mStrsql & vbCrLf & mOrderDWonload & vbCrLf & mStrResponse)
+                        CreateTextFile("Errlog_Update" & Now.ToString("ddMMMyyyyHHmmssff") & ".txt", mStrsql & vbCrLf & mOrderDownload & vbCrLf & mStrResponse)
                     End If
                 Next
             End If
