@@ -224,7 +224,7 @@ Open_Again:
             mJsonObjectDownload = mJsonObjectDownload.GetValue("response")
             jaryOrders = mJsonObjectDownload.GetValue("result")
 
-            If mStrResponse Is Nothing = False And jaryOrders Is Nothing = False Then
+            If mStrResponse IsNot Nothing And jaryOrders IsNot Nothing Then
                 ' This first report sends the order count rather than a percent. ProgressChanged
                 ' turns any value over 100 into 1.
                 BackgroundWorker1.ReportProgress(jaryOrders.Count)
@@ -261,7 +261,7 @@ Open_Again:
                         mJsonObjectDownloadOrder = mJsonObjectDownloadOrder.GetValue("result")
 
                         mValidOrder = mJsonObjectDownloadOrder.GetValue("validOrders")
-                        ' Returning here skips the status report for this order.
+                        ' Going on to the next order here skips the status report for this order.
                         If mValidOrder Is Nothing Then Continue For
 
                         For i = 0 To mValidOrder.Count - 1
@@ -426,36 +426,31 @@ Check_Status:
     Function CheckStatusErr() As Boolean
         ' to be use for read operation to ignore duplicate entries
         Select Case mStatusCode
-            Case (400 + 0) ' Record already exist in database, so skip insertion
+            Case HttpStatusCode.BadRequest ' Record already exist in database, so skip insertion
                 Return True
-            Case (400 + 1)
+            Case HttpStatusCode.Unauthorized
                 Return True
-            Case (400 + 3)
+            Case HttpStatusCode.Forbidden
                 Return True
-            Case (400 + 4)
+            Case HttpStatusCode.NotFound
                 Return True
-            Case (400 + 5)
+            Case HttpStatusCode.MethodNotAllowed
                 Return True
-            Case (400 + 12)
+            Case HttpStatusCode.PreconditionFailed
                 Return True
-            Case Else
-                Select Case mStatusCode
-                    Case Is > 400
-                        Return True
-                End Select
+            Case Is > HttpStatusCode.BadRequest
+                Return True
         End Select
         Return False
     End Function
     Function methodRequestGet(ByVal url As String) As String
         Try
             Dim client As New WebClient()
-            Dim response As String
 
-            response = client.DownloadString(url)
+            mStrResponse = client.DownloadString(url)
             ' The status code is recorded for both success and error responses, because
             ' CheckStatusErr reads it after every request. DownloadString succeeds only on 2xx.
             mStatusCode = HttpStatusCode.OK
-            mStrResponse = response
         Catch ex As WebException
             ' An error response's body is returned for the error log. An error with no response,
             ' such as a refused connection, goes on to DownloadOrder, which logs its message.
