@@ -456,7 +456,9 @@ Check_Status:
             ' such as a refused connection, goes on to DownloadOrder, which logs its message.
             If ex.Response Is Nothing Then Throw
             mStatusCode = CType(ex.Response, HttpWebResponse).StatusCode
-            mStrResponse = New StreamReader(ex.Response.GetResponseStream).ReadToEnd
+            Using reader = New StreamReader(ex.Response.GetResponseStream)
+                mStrResponse = reader.ReadToEnd
+            End Using
         End Try
         Return mStrResponse
     End Function
